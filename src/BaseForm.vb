@@ -6,11 +6,11 @@ Friend NotInheritable Class BaseForm
 	Inherits Form
 	Private Shared MyInstance As BaseForm
 	''' <summary>
-	''' Any "/u" in the full command line, including the executable path, selects uninstall
-	''' mode. The match is case-sensitive. This is a field initializer, so it is set before
-	''' InitializeComponent reads it.
+	''' A "/u" argument after the executable path selects uninstall mode. The match is
+	''' case-sensitive. This is a field initializer, so it is set before InitializeComponent
+	''' reads it.
 	''' </summary>
-	Private IsInstall As Boolean = Not Environment.CommandLine.Contains("/u")
+	Private IsInstall As Boolean = Array.IndexOf(Environment.GetCommandLineArgs(), "/u", 1) < 0
 	Friend Sub New()
 		' This must be set before any page is built, because the shared methods reach the form
 		' only through this field.

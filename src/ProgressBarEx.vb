@@ -128,6 +128,7 @@ Friend NotInheritable Class ProgressBarEx
     End Sub
 
     Friend Sub SetProgressState(ByVal state As TBPFLAG)
+        If System.Environment.OSVersion.Platform <> PlatformID.Win32NT Then Exit Sub
         If System.Environment.OSVersion.Version.Major < 6 Then Exit Sub
         If System.Environment.OSVersion.Version.Minor < 1 Then Exit Sub
         Dim f As Form = FindForm()
@@ -140,6 +141,7 @@ Friend NotInheritable Class ProgressBarEx
     End Sub
 
     Friend Sub SetProgressValue(ByVal current As ULong, ByVal maximum As ULong)
+        If System.Environment.OSVersion.Platform <> PlatformID.Win32NT Then Exit Sub
         If System.Environment.OSVersion.Version.Major < 6 Then Exit Sub
         If System.Environment.OSVersion.Version.Minor < 1 Then Exit Sub
         ' In marquee the taskbar shows no fraction, so values are not sent.
