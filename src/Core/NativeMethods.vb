@@ -1,5 +1,3 @@
-Imports System.Runtime.InteropServices
-
 Namespace Global.Install.Core
     Friend Module NativeMethods
         <DllImport("user32.dll")>

@@ -1,5 +1,3 @@
-Imports Microsoft.Win32
-
 ''' <summary>
 ''' The real start, Install.exe under Mono, in a fresh working folder. Program Files is empty
 ''' under Mono, so the default folder is Shotty under the working folder.
