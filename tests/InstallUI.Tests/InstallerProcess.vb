@@ -9,7 +9,10 @@ Friend NotInheritable Class InstallerProcess
     Private ReadOnly Running As Process
 
     Friend Sub New(ByVal workingFolder As String, ByVal exe As String, Optional ByVal arguments As String = "")
-        Running = Process.Start(New ProcessStartInfo("mono", """" & exe & """ " & arguments) With {.WorkingDirectory = workingFolder, .UseShellExecute = False})
+        Dim info As New ProcessStartInfo("mono", """" & exe & """ " & arguments) With {.WorkingDirectory = workingFolder, .UseShellExecute = False}
+        ' The clicks find the controls by their English texts.
+        info.EnvironmentVariables("LANG") = "C"
+        Running = Process.Start(info)
     End Sub
 
     Private Shared Function Windows(ByVal name As String) As String()
