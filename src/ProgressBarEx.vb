@@ -112,7 +112,7 @@ Friend NotInheritable Class ProgressBarEx
                 Me.Style = ProgressBarStyle.Blocks
         End Select
         ' Taskbar progress needs version 6.1 or later. On 6.0 only the bar itself changes.
-        If System.Environment.OSVersion.Version.Minor > 0 Then
+        If System.Environment.OSVersion.Version >= New Version(6, 1) Then
             Me.SetProgressState(CType(State, TBPFLAG))
         End If
         RaiseEvent StateChanged(Me, State)
@@ -130,7 +130,7 @@ Friend NotInheritable Class ProgressBarEx
     Friend Sub SetProgressState(ByVal state As TBPFLAG)
         If System.Environment.OSVersion.Platform <> PlatformID.Win32NT Then Exit Sub
         If System.Environment.OSVersion.Version.Major < 6 Then Exit Sub
-        If System.Environment.OSVersion.Version.Minor < 1 Then Exit Sub
+        If System.Environment.OSVersion.Version.Major = 6 AndAlso System.Environment.OSVersion.Version.Minor < 1 Then Exit Sub
         Dim f As Form = FindForm()
         If f Is Nothing Then Exit Sub
         Me.TaskbarList.SetProgressState(f.Handle, state)
@@ -143,7 +143,7 @@ Friend NotInheritable Class ProgressBarEx
     Friend Sub SetProgressValue(ByVal current As ULong, ByVal maximum As ULong)
         If System.Environment.OSVersion.Platform <> PlatformID.Win32NT Then Exit Sub
         If System.Environment.OSVersion.Version.Major < 6 Then Exit Sub
-        If System.Environment.OSVersion.Version.Minor < 1 Then Exit Sub
+        If System.Environment.OSVersion.Version.Major = 6 AndAlso System.Environment.OSVersion.Version.Minor < 1 Then Exit Sub
         ' In marquee the taskbar shows no fraction, so values are not sent.
         If _State = vState.Marquee Then Exit Sub
         Dim f As Form = FindForm()

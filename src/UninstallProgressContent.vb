@@ -26,12 +26,16 @@ Partial Friend NotInheritable Class UninstallProgressContent
                 Me.Worker.ReportProgress(0, Core.Localization.GetString("Uninstall.ExitShotty"))
                 ' The running tool is closed first so its files are not in use when they are
                 ' deleted. It gets 5 seconds to exit on its own before it is killed.
-                For Each P As Process In Process.GetProcessesByName("Shotty")
-                    P.CloseMainWindow()
-                    P.WaitForExit(5000)
-                    If Not P.HasExited Then P.Kill()
-                    P.Dispose()
-                Next
+                Dim Found As Process() = Process.GetProcessesByName("Shotty")
+                Try
+                    For Each P As Process In Found
+                        P.CloseMainWindow()
+                        P.WaitForExit(5000)
+                        If Not P.HasExited Then P.Kill()
+                    Next
+                Finally
+                    For Each P As Process In Found : P.Dispose() : Next
+                End Try
                 Exit Do
             Catch ex As System.Exception
                 Select Case App.DisplayError(ex)
