@@ -13,7 +13,7 @@ Friend Module App
     Friend InstallConfig_Shortcut As Boolean = True
     Friend InstallConfig_Autorun As Boolean = False
     Friend InstallConfig_StartShotty As Boolean = True
-    Friend ÚninstallConfig_RemoveConfig As Boolean = True
+    Friend UninstallConfig_RemoveConfig As Boolean = True
 
     Friend Sub Main()
         Application.Run(New BaseForm)

@@ -336,7 +336,7 @@ End Class
 
 ''' <summary>
 ''' Screen for choosing whether to remove settings on uninstall. The checkbox mirrors
-''' ÚninstallConfig_RemoveConfig in both directions.
+''' UninstallConfig_RemoveConfig in both directions.
 ''' </summary>
 Friend NotInheritable Class UninstallConfigContent
     Inherits Control
@@ -349,7 +349,7 @@ Friend NotInheritable Class UninstallConfigContent
 
     Private Sub InitializeComponent()
         RemoveConfigCheckbox.Text = Localization.GetString("Uninstall.RemoveSettings")
-        RemoveConfigCheckbox.Checked = ÚninstallConfig_RemoveConfig
+        RemoveConfigCheckbox.Checked = UninstallConfig_RemoveConfig
         Controls.Add(RemoveConfigCheckbox)
     End Sub
 
@@ -363,7 +363,7 @@ Friend NotInheritable Class UninstallConfigContent
     End Sub
 
     Private Sub RemoveConfigCheckbox_CheckedChanged(ByVal sender As Object, ByVal e As EventArgs) Handles RemoveConfigCheckbox.CheckedChanged
-        ÚninstallConfig_RemoveConfig = RemoveConfigCheckbox.Checked
+        UninstallConfig_RemoveConfig = RemoveConfigCheckbox.Checked
     End Sub
 End Class
 

@@ -71,7 +71,7 @@ Partial Friend NotInheritable Class UninstallProgressContent
             Try
                 Me.Worker.ReportProgress(60, Core.Localization.GetString("Uninstall.RemoveConfig"))
                 Dim ConfigFolder As String = IO.Path.Combine(System.Environment.GetFolderPath(System.Environment.SpecialFolder.LocalApplicationData), "Shotty")
-                If App.ÚninstallConfig_RemoveConfig AndAlso IO.Directory.Exists(ConfigFolder) = True Then IO.Directory.Delete(ConfigFolder, True)
+                If App.UninstallConfig_RemoveConfig AndAlso IO.Directory.Exists(ConfigFolder) = True Then IO.Directory.Delete(ConfigFolder, True)
                 Exit Do
             Catch ex As System.Exception
                 Select Case App.DisplayError(ex)
