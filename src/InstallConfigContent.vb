@@ -8,9 +8,9 @@ Friend NotInheritable Class InstallConfigContent
 		InitializeComponent()
 	End Sub
 	Private Sub Me_Resize(ByVal sender As Object, ByVal e As EventArgs) Handles Me.Resize
-		Dim thorizcenter As Integer = Width \ 2, tvertcenter As Integer = Height \ 2
+		Dim halfWidth As Integer = Width \ 2
 		' Centers a 300-pixel column. For example, a 470-wide page gives a left edge of 85.
-		Dim centerleft As Integer = thorizcenter - 150
+		Dim centerleft As Integer = halfWidth - 150
 		' Labels sit 5 pixels left of and above their controls.
 		Dim topY As Integer = -5
 		ModeLabel.Bounds = New Rectangle(centerleft - 5, topY, 300, 30)

@@ -4,11 +4,11 @@ Friend NotInheritable Class InstallFinishedContent
 		InitializeComponent()
 	End Sub
 	Private Sub Me_Resize(ByVal sender As Object, ByVal e As EventArgs) Handles Me.Resize
-		Dim thorizcenter As Integer = Width \ 2, tvertcenter As Integer = Height \ 2
+		Dim halfWidth As Integer = Width \ 2, halfHeight As Integer = Height \ 2
 		' The label ends just above the vertical center and starts 5 pixels left of the
 		' checkbox.
-		FinishedLabel.Bounds = New Rectangle(thorizcenter - 155, tvertcenter - 32, 300, 30)
-		StartShottyCheckbox.Bounds = New Rectangle(thorizcenter - 150, tvertcenter + 2, 300, 30)
+		FinishedLabel.Bounds = New Rectangle(halfWidth - 155, halfHeight - 32, 300, 30)
+		StartShottyCheckbox.Bounds = New Rectangle(halfWidth - 150, halfHeight + 2, 300, 30)
 	End Sub
 	Private Sub StartShottyCheckbox_CheckedChanged(ByVal sender As Object, ByVal e As EventArgs) Handles StartShottyCheckbox.CheckedChanged
 		' BaseForm reads this value on step 4 to decide whether to launch the tool.
