@@ -129,8 +129,7 @@ Friend NotInheritable Class InstallProgressContent
                     Exit Do
                 End Using
             Catch ex As Exception
-                Dim treatment = DisplayError(ex)
-                Select Case treatment
+                Select Case DisplayError(ex)
                     Case DialogResult.Ignore
                         Exit Do
                     Case DialogResult.Abort
@@ -152,8 +151,7 @@ Friend NotInheritable Class InstallProgressContent
                     End If
                     Exit Do
                 Catch ex As Exception
-                    Dim treatment = DisplayError(ex)
-                    Select Case treatment
+                    Select Case DisplayError(ex)
                         Case DialogResult.Ignore
                             Exit Do
                         Case DialogResult.Abort
@@ -187,8 +185,7 @@ Friend NotInheritable Class InstallProgressContent
                     System.IO.File.Copy(System.Windows.Forms.Application.ExecutablePath, System.IO.Path.Combine(InstallConfig_Directory, "Install.exe"), True)
                     Exit Do
                 Catch ex As Exception
-                    Dim treatment = DisplayError(ex)
-                    Select Case treatment
+                    Select Case DisplayError(ex)
                         Case DialogResult.Ignore
                             Exit Do
                         Case DialogResult.Abort
@@ -204,8 +201,7 @@ Friend NotInheritable Class InstallProgressContent
                     WriteUninstallInfo(exe)
                     Exit Do
                 Catch ex As Exception
-                    Dim treatment = DisplayError(ex)
-                    Select Case treatment
+                    Select Case DisplayError(ex)
                         Case DialogResult.Ignore
                             Exit Do
                         Case DialogResult.Abort
@@ -222,8 +218,7 @@ Friend NotInheritable Class InstallProgressContent
                     End If
                     Exit Do
                 Catch ex As Exception
-                    Dim treatment = DisplayError(ex)
-                    Select Case treatment
+                    Select Case DisplayError(ex)
                         Case DialogResult.Ignore
                             Exit Do
                         Case DialogResult.Abort
@@ -240,8 +235,7 @@ Friend NotInheritable Class InstallProgressContent
                     End If
                     Exit Do
                 Catch ex As Exception
-                    Dim treatment = DisplayError(ex)
-                    Select Case treatment
+                    Select Case DisplayError(ex)
                         Case DialogResult.Ignore
                             Exit Do
                         Case DialogResult.Abort
@@ -270,8 +264,7 @@ Friend NotInheritable Class InstallProgressContent
                     End If
                     Exit Do
                 Catch ex As Exception
-                    Dim treatment = DisplayError(ex)
-                    Select Case treatment
+                    Select Case DisplayError(ex)
                         Case DialogResult.Ignore
                             Exit Do
                         Case DialogResult.Abort
@@ -298,8 +291,7 @@ Friend NotInheritable Class InstallProgressContent
                     Next
                     Exit Do
                 Catch ex As Exception
-                    Dim treatment = DisplayError(ex)
-                    Select Case treatment
+                    Select Case DisplayError(ex)
                         Case DialogResult.Ignore
                             Exit Do
                         Case DialogResult.Abort
