@@ -12,6 +12,8 @@ Friend NotInheritable Class InstallerProcess
         Dim info As New ProcessStartInfo("mono", """" & exe & """ " & arguments) With {.WorkingDirectory = workingFolder, .UseShellExecute = False}
         ' The clicks find the controls by their English texts.
         info.EnvironmentVariables("LANG") = "C"
+        ' Abort's FailFast would otherwise have Mono attach gdb for a backtrace, which can hang.
+        info.EnvironmentVariables("MONO_DEBUG") = "no-gdb-backtrace"
         Running = Process.Start(info)
     End Sub
 
